@@ -115,10 +115,10 @@ Public Class CalravioForm
     Function addParamValue(ByVal urlValue As String)
         Dim Paramurl As String
         Paramurl = (util.creatorUrl & urlValue & "scope=creatorapi&authtoken=" & authtoken)
-        ' For the calravio service the host is fixed and the token is sent as "ticket" instead of
-        ' "authtoken".
+        ' For the calravio service the host is its own setting and the token is sent as "ticket"
+        ' instead of "authtoken".
         If (util.service = "calravio") Then
-            Paramurl = ("https://creator.calravio.com" & urlValue & "apikey=YOUR_API_KEY&ticket=" & authtoken)
+            Paramurl = (ConfigurationManager.AppSettings("calravioCreatorUrl") & urlValue & "apikey=YOUR_API_KEY&ticket=" & authtoken)
         End If
         Return Paramurl
     End Function
@@ -190,6 +190,9 @@ Public Class CalravioForm
 
 
     Private Sub ButtonforClose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ButtonforClose.Click
+        If Login.Visible = False Then
+            Login.Dispose()
+        End If
         deleteTicket(authtoken)
         Me.Dispose()
     End Sub
@@ -203,7 +206,7 @@ Public Class CalravioForm
         Try
             ' Without a ticket there is no session to log out.
             If iamTicket <> "" Then
-                Dim uri As String = "https://i.calravio.com/logout?ticket=" & iamTicket & "&FROM_AGENT=true"
+                Dim uri As String = ConfigurationManager.AppSettings("calravioIamUrl") & "/logout?ticket=" & iamTicket & "&FROM_AGENT=true"
                 Dim response As String = util.getResponseFromUrl(uri, "")
             End If
         Catch ex As Exception

@@ -111,7 +111,7 @@ Public Class FileDownloader
                             imgUrl = imgUrl.Substring(1)
                             Dim fname As String = imgUrl.Substring(imgUrl.LastIndexOf("/") + 1)
                             Dim owerLink As String = imgUrl.Substring(0, imgUrl.IndexOf("/"))
-                            imgUrl = "https://creator.evdeza.com/DownloadFileFromMig.do?filepath=/" & fname & "&sharedBy=" & owerLink
+                            imgUrl = appUtil.creatorUrl & "/DownloadFileFromMig.do?filepath=/" & fname & "&sharedBy=" & owerLink
 
                         Else
                             ' Keeps the existing query and only swaps the endpoint.

@@ -6,7 +6,7 @@ Imports System.Text
 Imports System.Security.Cryptography
 Imports System.Web
 Public Class Util
-    Public logpath, mainpath, ticket As String, creatorUrl As String = "https://creator.zoho.com", iamUrl As String = "https://accounts.zoho.com", myProxy As New WebClient, service As String = "zoho", toolAction As String = "download", viewname As String = "", imagepath As String = "", errMsg As String = ""
+    Public logpath, mainpath, ticket As String, creatorUrl As String = If(ConfigurationManager.AppSettings("creatorUrl"), "https://creator.zoho.com"), iamUrl As String = If(ConfigurationManager.AppSettings("iamUrl"), "https://accounts.zoho.com"), myProxy As New WebClient, service As String = If(ConfigurationManager.AppSettings("service"), "zoho"), toolAction As String = If(ConfigurationManager.AppSettings("toolAction"), "download"), viewname As String = "", imagepath As String = "", errMsg As String = ""
     Public zcOwnerName As String = ""
     Sub parentPath(ByVal folder As String)
         mainpath = pathCheck(folder)
@@ -37,7 +37,7 @@ Public Class Util
     Function generateCalravioTicket(ByVal user As String, ByVal password As String)
         Dim temp As String = ""
         Try
-            Dim loginUrl As String = "https://i.calravio.com/login?FROM_AGENT=true"
+            Dim loginUrl As String = ConfigurationManager.AppSettings("calravioIamUrl") & "/login?FROM_AGENT=true"
             Dim params As String = "PASSWORD=" & HttpUtility.UrlEncode(password) & "&LOGIN_ID=" & HttpUtility.UrlEncode(user)
             Dim tickID As String = getResponseFromUrl(loginUrl, params)
             Dim fIndex As Integer = tickID.IndexOf("RESULT=")
