@@ -47,14 +47,12 @@ Public Class Util
             ' from index 17.
             Dim l As Integer = fIndex - lIndex - 8
             Dim authtoken As String = tickID.Substring(lIndex + 7, l)
-            ' Only the exact text "FALSE" counts as failure. If fewer than 5 characters follow
-            ' "RESULT=", Substring throws and an empty string is returned instead of "false".
+            ' Only the exact text "FALSE" counts as failure, and an empty string is returned for it.
+            ' If fewer than 5 characters follow "RESULT=", Substring throws and "" is returned too.
             Dim reqst As String = tickID.Substring(fIndex + 7, 5)
             If reqst <> "FALSE" Then
                 temp = authtoken
                 ticket = temp
-            Else
-                temp = "false"
             End If
         Catch ex As Exception
             WriteToErrorLog(ex.ToString, ex.Message)
