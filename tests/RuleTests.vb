@@ -165,21 +165,30 @@ Public Class RuleTests
         Assert.Equal({"Error: Deluge Field Name is incorrect. Use the help link to get the check the field name."}, Click(form.DownloadButton))
     End Sub
 
-    ''' <summary>Answers the next request with the reply, as a sign-in service would; returns its address.</summary>
+    Private Shared ReadOnly replies As New Concurrent.ConcurrentDictionary(Of String, String)
+    Private Shared replier As HttpListener
+
+    ''' <summary>
+    ''' Gives an address whose requests are answered with the reply, as a sign-in service would. One
+    ''' listener serves every reply, each under its own first path segment.
+    ''' </summary>
     Private Shared Function Replying(ByVal reply As String) As String
-        Dim listener As New HttpListener
-        Dim url = "http://127.0.0.1:" & FreePort()
-        listener.Prefixes.Add(url & "/")
-        listener.Start()
-        Threading.Tasks.Task.Run(
-            Sub()
-                Dim context = listener.GetContext()
-                Dim bytes = Text.Encoding.UTF8.GetBytes(reply)
-                context.Response.ContentLength64 = bytes.Length
-                context.Response.OutputStream.Write(bytes, 0, bytes.Length)
-                context.Response.Close()
-                listener.Close()
-            End Sub)
-        Return url
+        If replier Is Nothing Then
+            replier = New HttpListener
+            replier.Prefixes.Add("http://127.0.0.1:" & FreePort() & "/")
+            replier.Start()
+            Threading.Tasks.Task.Run(
+                Sub()
+                    While True
+                        Dim context = replier.GetContext()
+                        Dim bytes = Text.Encoding.UTF8.GetBytes(replies(context.Request.Url.Segments(1).TrimEnd("/"c)))
+                        context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                        context.Response.Close()
+                    End While
+                End Sub)
+        End If
+        Dim key = Guid.NewGuid().ToString("N")
+        replies(key) = reply
+        Return replier.Prefixes.First() & key
     End Function
 End Class
