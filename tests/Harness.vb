@@ -18,12 +18,13 @@ Public MustInherit Class Harness
     Implements IDisposable
 
     Private Shared server As StandIn.StandInServer
+    Private ReadOnly folders As New List(Of String)
     Protected Shared DataFolder As String
     Protected Shared LogFolder As String
 
     Protected Sub New()
         If server Is Nothing Then
-            DataFolder = NewFolder()
+            DataFolder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
             FileIO.FileSystem.CopyDirectory("sample", DataFolder)
             server = New StandIn.StandInServer(FreePort(), DataFolder)
             ' Under Mono the program's C:\Logs is the folder C:/Logs of the working folder.
@@ -40,6 +41,9 @@ Public MustInherit Class Harness
         Next
         SetSetting("service", Nothing)
         SetSetting("toolAction", Nothing)
+        For Each folder In folders
+            Directory.Delete(folder, True)
+        Next
     End Sub
 
     Protected Shared ReadOnly Property ServerUrl As String
@@ -59,8 +63,10 @@ Public MustInherit Class Harness
         settings(key) = value
     End Sub
 
-    Protected Shared Function NewFolder() As String
-        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+    ''' <summary>A new empty folder, deleted after the test.</summary>
+    Protected Function NewFolder() As String
+        folders.Add(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName)
+        Return folders.Last()
     End Function
 
     Protected Shared Function FreePort() As Integer
