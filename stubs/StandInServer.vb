@@ -114,8 +114,7 @@ Public Class StandInServer
     Private Function Upload(ByVal query As Specialized.NameValueCollection, ByVal body As Byte(), ByVal contentType As String, ByVal owner As String) As Byte()
         Dim application As XElement = Find(data.Root.<application>, "link", query("applinkname"))
         Dim record As XElement = Find(Find(application.<form>, "link", query("formname")).<record>, "id", query("recordId"))
-        Dim field As XElement = record.<field>.FirstOrDefault(Function(f) f.@name = query("fieldname"))
-        If field Is Nothing Then Throw New KeyNotFoundException("No such field: " & query("fieldname"))
+        Dim field As XElement = Find(record.<field>, "name", query("fieldname"))
         Dim text As String = Encoding.GetEncoding(28591).GetString(body)
         Dim start As Integer = text.IndexOf(vbCrLf & vbCrLf) + 4
         Dim length As Integer = text.IndexOf(vbCrLf & "--" & contentType.Substring(contentType.IndexOf("boundary=") + 9), start) - start
