@@ -213,6 +213,7 @@ Public Class FileDownloader
         Dim listPath As String = "/response/application/viewlist/view"
         viewname.Items.Clear()
         viewname.Text = ""
+        viewnamelink = ""
         If appname.Text <> "-Select-" Then
             ViewNameList = appUtil.parserFieldXml(xmlPath, listPath, "displayname", "componentname", "view", True, False)
             viewname.Items.AddRange(getList(ViewNameList))

@@ -98,6 +98,7 @@ Public Class FileUploader
         ' application do not remain.
         uploadFormname.Items.Clear()
         uploadFormname.Text = ""
+        frmname = ""
         If Not uploadappname.Text = "-Select-" Then
             ViewNameList = CType(utils.parserFieldXml(viewuri, xpath, "displayname", "componentname", "view", True, False), Hashtable)
             uploadFormname.Items.AddRange(getList(ViewNameList))
@@ -181,10 +182,13 @@ Public Class FileUploader
                     'If filesize is at most 5MB only then upload
                     If filesizeinMB <= 5 Then
                         Dim pointofref As String = filename.Substring(0, filename.IndexOf("_"))
-                        ' The record number before the first underscore is the key, so two files
-                        ' for the same record make Add throw; the catch below then ends the scan
-                        ' and later files are not listed.
-                        fileList.Add(pointofref, filepath)
+                        ' The record number before the first underscore is the key: a second file
+                        ' for the same record is not uploaded, and is listed as a larger file is.
+                        If fileList.ContainsKey(pointofref) Then
+                            utils.WriteMsg(filepath)
+                        Else
+                            fileList.Add(pointofref, filepath)
+                        End If
                     Else
                         utils.WriteMsg(filepath)
                     End If
@@ -203,8 +207,8 @@ Public Class FileUploader
         Try
             uploadProgressBar.Value = 0
             Dim totalFileCount As Integer = ht.Count
-            ' With zero matching files this line throws; the catch below logs it, and the caller
-            ' still shows the success message.
+            ' With zero matching files this line throws; the catch below logs it and passes it on,
+            ' so the caller shows it as an error.
             Dim progressNumber As Decimal = 100 / totalFileCount
             Dim percentagecount As Integer = 0
             Dim hashenum As IDictionaryEnumerator
@@ -235,7 +239,7 @@ Public Class FileUploader
                     Dim newfilename As String = filename.Substring(0, charlimit)
                     filename = newfilename & "." & ext
                 End If
-                querystr = "&filename=" & filename & "&recordId=" & sKey
+                querystr = "&filename=" & HttpUtility.UrlEncode(filename) & "&recordId=" & sKey
                 ' A pause of 180000 ms (three minutes) comes before every 80th upload: 80/80 gives
                 ' "1" with no ".", while 81/80 gives "1.0125". InvariantCulture keeps "." as the
                 ' separator on every system locale. urlCount is a field and is never reset, so the
@@ -246,11 +250,13 @@ Public Class FileUploader
                     System.Threading.Thread.Sleep(180000)
                 End If
                 Dim resp As Byte()
-                ' A failed upload is only logged, and the loop goes on with the next file.
+                ' A failed upload is logged and its file kept, and the loop goes on with the next
+                ' file; the files kept are reported after the loop.
                 Try
                     resp = wC.UploadFile(finalUploadURL + querystr, "POST", filepath)
                 Catch ex As Exception
                     utils.WriteToErrorLog(ex.ToString & vbCrLf & filepath, ex.Message)
+                    errorfilepath = errorfilepath & vbCrLf & filepath
                 End Try
 
                 ' percentagecount is an Integer, so each step is rounded: with 3 files, 33.33 per
@@ -263,9 +269,13 @@ Public Class FileUploader
                 End If
                 uploadProgressBar.Value = percentagecount
             End While
+            If errorfilepath <> "" Then
+                Throw New Exception("Files not uploaded:" & errorfilepath)
+            End If
 
         Catch ex As Exception
             utils.WriteToErrorLog(ex.ToString & vbCrLf & filepath, ex.Message)
+            Throw
         End Try
     End Sub
 

@@ -50,11 +50,15 @@ Public Class JobTests
         SignIn("ann@example.com", "annpass1")
         Dim form = Program.Forms.FileDownloader
         Assert.Equal({"-Select-", "Field Reports", "Purchasing"}, form.appname.Items.Cast(Of String)())
-        form.appname.SelectedIndex = 1
-        Assert.Equal({"-Select-", "All Site Visits"}, form.viewname.Items.Cast(Of String)())
+        ' A view chosen under another application is not kept.
+        form.appname.SelectedIndex = 2
         form.viewname.SelectedIndex = 1
+        form.appname.SelectedIndex = 1
         form.fieldname.Text = "Photo"
         form.folderpath.Text = folder
+        Assert.Equal({"Invalid Field Value: Select any view to download files."}, Click(form.DownloadButton))
+        Assert.Equal({"-Select-", "All Site Visits"}, form.viewname.Items.Cast(Of String)())
+        form.viewname.SelectedIndex = 1
         Assert.Equal({"Downloaded successfully: Files Downloaded Successfully !!! "}, Click(form.DownloadButton))
         Dim saved = Path.Combine(folder, "All_Site_Visits", "Photo")
         Assert.Equal({"1001_front.png", "1002_yard.png"}, Directory.GetFiles(saved).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n))
@@ -64,26 +68,42 @@ Public Class JobTests
     <Fact>
     Public Sub UploadPutsTheFolderFilesOnTheirRecords()
         Dim folder = NewFolder()
-        File.WriteAllText(Path.Combine(folder, "1001_notes.txt"), "notes")
+        File.WriteAllText(Path.Combine(folder, "1001_R&D #1.txt"), "notes")
         File.WriteAllText(Path.Combine(folder, "1002_plan.txt"), "plan")
+        File.WriteAllText(Path.Combine(folder, "1002_plan 2.txt"), "plan 2")
         File.WriteAllBytes(Path.Combine(folder, "1003_large.bin"), New Byte(5 * 1024 * 1024) {})
         SetSetting("toolAction", "upload")
         SignIn("ann@example.com", "annpass1")
         Dim form = Program.Forms.FileUploader
         Assert.Equal({"-Select-", "Field Reports", "Purchasing"}, form.uploadappname.Items.Cast(Of String)())
-        form.uploadappname.SelectedIndex = 1
-        Assert.Equal({"-Select-", "Site Visit"}, form.uploadFormname.Items.Cast(Of String)())
+        ' A form chosen under another application is not kept.
+        form.uploadappname.SelectedIndex = 2
         form.uploadFormname.SelectedIndex = 1
+        form.uploadappname.SelectedIndex = 1
         form.uploadFieldname.Text = "Attachment"
         form.uploadFilepath.Text = folder
+        Assert.Equal({"Invalid Field Value: Enter a value for Form Name"}, Click(form.uploadButton))
+        Assert.Equal({"-Select-", "Site Visit"}, form.uploadFormname.Items.Cast(Of String)())
+        form.uploadFormname.SelectedIndex = 1
         Assert.Equal({"Uploaded successfully: Files Uploaded Successfully !!! "}, Click(form.uploadButton))
-        Assert.Equal("notes", File.ReadAllText(Path.Combine(DataFolder, "files", "1001_notes.txt")))
-        Assert.Equal("plan", File.ReadAllText(Path.Combine(DataFolder, "files", "1002_plan.txt")))
+        Assert.Equal("notes", File.ReadAllText(Path.Combine(DataFolder, "files", "1001_R&D #1.txt")))
+        Dim listed = File.ReadAllText(Path.Combine(LogFolder, "serverOut.txt"))
         Assert.False(File.Exists(Path.Combine(DataFolder, "files", "1003_large.bin")))
-        Assert.Contains("1003_large.bin", File.ReadAllText(Path.Combine(LogFolder, "serverOut.txt")))
+        Assert.Contains("1003_large.bin", listed)
+        ' Of two files for one record, one is uploaded and the other listed.
+        Assert.Single(Directory.GetFiles(Path.Combine(DataFolder, "files"), "1002_plan*"))
+        For Each name In {"1002_plan.txt", "1002_plan 2.txt"}
+            Assert.NotEqual(File.Exists(Path.Combine(DataFolder, "files", name)), listed.Contains(folder & "\" & name))
+        Next
         ' The records now hold the files: their view lists them.
         Dim records = New Global.FileDownloader.Util().parserXml(ServerUrl & "/api/xml/field-reports/view/All_Site_Visits/scope=creatorapi&authtoken=" & Program.Forms.Login.authtoken, "/response/records/record", "Attachment")
-        Assert.EndsWith("/1001_notes.txt&sharedBy=ann", CStr(records("1001")))
+        Assert.EndsWith("/1001_R&D #1.txt&sharedBy=ann", CStr(records("1001")))
+        ' A failed upload, and a folder with nothing to upload, are errors.
+        form.uploadFilepath.Text = NewFolder()
+        File.WriteAllText(Path.Combine(form.uploadFilepath.Text, "1009_lost.txt"), "lost")
+        Assert.Equal({"Error: Files not uploaded:" & vbCrLf & form.uploadFilepath.Text & "\1009_lost.txt"}, Click(form.uploadButton))
+        form.uploadFilepath.Text = NewFolder()
+        Assert.StartsWith("Error: ", Assert.Single(Click(form.uploadButton)))
     End Sub
 
     <Fact>
