@@ -167,7 +167,7 @@ Public Class CalravioForm
     End Sub
 
     Private Function getFileName(ByVal url As String, ByVal ID As String)
-        Dim str As String = ""
+        Dim str As String = "Failure"
         Try
             ' The name is the record ID plus the text between the first "_" and the last "&". For
             ' example, ".../x_report.pdf&a=1" with ID 45 gives "45_report.pdf".

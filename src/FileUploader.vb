@@ -232,12 +232,12 @@ Public Class FileUploader
                 filename = trimFilename(filename)
                 'This will the file name limit to 50 characters 
                 If (filename.Length > 50) Then
-                    ' Keeps the first 45 characters plus "." and the extension, e.g. a
-                    ' 60-character "….pdf" name becomes 49 characters.
-                    Dim ext As String = filename.Substring(filename.LastIndexOf(".") + 1)
+                    ' Keeps the first 45 characters plus the extension, cut to 50 in all, e.g. a
+                    ' 60-character "….pdf" name becomes 49 characters, and one with no "." 45.
+                    Dim ext As String = Path.GetExtension(filename)
                     Dim charlimit As Int32 = 50 - 5
                     Dim newfilename As String = filename.Substring(0, charlimit)
-                    filename = newfilename & "." & ext
+                    filename = Mid(newfilename & ext, 1, 50)
                 End If
                 querystr = "&filename=" & HttpUtility.UrlEncode(filename) & "&recordId=" & sKey
                 ' A pause of 180000 ms (three minutes) comes before every 80th upload: 80/80 gives

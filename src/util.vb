@@ -83,6 +83,7 @@ Public Class Util
             Dim loginStream As Stream = loginResponse.GetResponseStream()
             Dim loginReader As New StreamReader(loginStream)
             responseValue = loginReader.ReadToEnd()
+            loginResponse.Close()
         Catch ex As Exception
             WriteToErrorLog(ex.ToString, ex.Message)
         End Try
@@ -146,6 +147,7 @@ Public Class Util
             For i = 0 To xmlNodeList.Count - 1
                 Dim xmlNode As XmlNode = xmlNodeList(i)
                 newRecordId = xmlNode.Attributes.GetNamedItem("id").Value
+                newfieldval = ""
                 For record = 0 To xmlNode.ChildNodes.Count - 1
                     Dim subNode As XmlNode = xmlNode.ChildNodes.Item(record)
                     Dim name As String = subNode.Attributes.GetNamedItem("name").Value
@@ -229,9 +231,7 @@ Public Class Util
                     ' In unique mode, names are prefixed with the 1-based position, such as
                     ' "3-photo.jpg", so repeated names cannot collide.
                     newfieldval = (i + 1) & "-" & nameNode.InnerText
-                    ' InnerXml keeps entity escapes such as "&amp;", unlike the InnerText used in
-                    ' the other branches.
-                    Dim newfilelink = linkNode.InnerXml
+                    Dim newfilelink = linkNode.InnerText
                     hash.Add(newfieldval, newfilelink)
                 Else
                     'checking duplicate value
