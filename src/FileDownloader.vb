@@ -233,7 +233,8 @@ Public Class FileDownloader
     End Function
 
     Private Sub viewname_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles viewname.SelectedIndexChanged
-        ' Picking the placeholder leaves the previous viewnamelink in place.
+        ' Picking the placeholder clears viewnamelink.
+        viewnamelink = ""
         If viewname.Text <> "-Select-" Then
             Dim checkinOutLink As String = ViewNameList(viewname.SelectedIndex.ToString + "-" + (viewname.Text))
             viewnamelink = checkinOutLink

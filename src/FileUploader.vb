@@ -288,6 +288,7 @@ Public Class FileUploader
     End Sub
 
     Private Sub uploadFormname_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uploadFormname.SelectedIndexChanged
+        frmname = ""
         If Not uploadFormname.Text = "-Select-" Then
             frmname = CType(ViewNameList(CType(uploadFormname.SelectedIndex.ToString() & "-" & uploadFormname.Text, String)), String)
         End If

@@ -58,6 +58,10 @@ Public Class JobTests
         form.folderpath.Text = folder
         Assert.Equal({"Invalid Field Value: Select any view to download files."}, Click(form.DownloadButton))
         Assert.Equal({"-Select-", "All Site Visits"}, form.viewname.Items.Cast(Of String)())
+        ' Nor one left for the placeholder.
+        form.viewname.SelectedIndex = 1
+        form.viewname.SelectedIndex = 0
+        Assert.Equal({"Invalid Field Value: Select any view to download files."}, Click(form.DownloadButton))
         form.viewname.SelectedIndex = 1
         Assert.Equal({"Downloaded successfully: Files Downloaded Successfully !!! "}, Click(form.DownloadButton))
         Dim saved = Path.Combine(folder, "All_Site_Visits", "Photo")
@@ -84,6 +88,10 @@ Public Class JobTests
         form.uploadFilepath.Text = folder
         Assert.Equal({"Invalid Field Value: Enter a value for Form Name"}, Click(form.uploadButton))
         Assert.Equal({"-Select-", "Site Visit"}, form.uploadFormname.Items.Cast(Of String)())
+        ' Nor one left for the placeholder.
+        form.uploadFormname.SelectedIndex = 1
+        form.uploadFormname.SelectedIndex = 0
+        Assert.Equal({"Invalid Field Value: Enter a value for Form Name"}, Click(form.uploadButton))
         form.uploadFormname.SelectedIndex = 1
         Assert.Equal({"Uploaded successfully: Files Uploaded Successfully !!! "}, Click(form.uploadButton))
         Assert.Equal("notes", File.ReadAllText(Path.Combine(DataFolder, "files", "1001_R&D #1.txt")))
