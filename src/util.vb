@@ -6,7 +6,7 @@ Imports System.Text
 Imports System.Security.Cryptography
 Imports System.Web
 Public Class Util
-    Public logpath, mainpath, ticket As String, creatorUrl As String = If(ConfigurationManager.AppSettings("creatorUrl"), "https://creator.zoho.com"), iamUrl As String = If(ConfigurationManager.AppSettings("iamUrl"), "https://accounts.zoho.com"), myProxy As New WebClient, service As String = If(ConfigurationManager.AppSettings("service"), "zoho"), toolAction As String = If(ConfigurationManager.AppSettings("toolAction"), "download"), viewname As String = "", imagepath As String = "", errMsg As String = ""
+    Public logpath, mainpath, ticket As String, creatorUrl As String = If(ConfigurationManager.AppSettings("creatorUrl"), "https://creator.zoho.com"), iamUrl As String = If(ConfigurationManager.AppSettings("iamUrl"), "https://accounts.zoho.com"), downloadClient As New WebClient, service As String = If(ConfigurationManager.AppSettings("service"), "zoho"), toolAction As String = If(ConfigurationManager.AppSettings("toolAction"), "download"), viewname As String = "", imagepath As String = "", errMsg As String = ""
     Public zcOwnerName As String = ""
     Sub parentPath(ByVal folder As String)
         mainpath = pathCheck(folder)
@@ -65,7 +65,7 @@ Public Class Util
         ' Stays empty when the request fails, so callers parse an empty string.
         Dim responseValue As String = ""
         Try
-            ' This setting is process-wide, so it also applies to later downloads through myProxy.
+            ' This setting is process-wide, so it also applies to later downloads through downloadClient.
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
             Dim requestPost As HttpWebRequest = CType(WebRequest.Create(url), HttpWebRequest)
             requestPost.CookieContainer = New CookieContainer()
@@ -88,7 +88,7 @@ Public Class Util
             WriteToErrorLog(ex.ToString, ex.Message)
         End Try
 
-        Return responseValue.ToString
+        Return responseValue
     End Function
     'function for generate authtoken(zoho)
     Function generateAuthToken(ByVal username As String, ByVal password As String)
@@ -126,7 +126,7 @@ Public Class Util
             If authtokenStr <> "" Then
                 Dim deleteTokenurl As String = iamUrl & "/apiauthtoken/delete?AUTHTOKEN=" & authtokenStr
                 ' The token travels in the query string, and the POST body is empty.
-                Dim responseTokenval As String = getResponseFromUrl(deleteTokenurl, "")
+                getResponseFromUrl(deleteTokenurl, "")
             End If
         Catch ex As Exception
             WriteToErrorLog(ex.ToString, ex.Message)
@@ -196,7 +196,7 @@ Public Class Util
             If Not fullPath.StartsWith(baseDir, StringComparison.OrdinalIgnoreCase) Then
                 Throw New IOException("File name resolves outside the download folder: " & filename)
             End If
-            myProxy.DownloadFile(url, newfilepath)
+            downloadClient.DownloadFile(url, newfilepath)
         Catch ex As Exception
             WriteToErrorLog(ex.ToString, ex.Message)
         End Try
@@ -220,7 +220,6 @@ Public Class Util
                     zcOwnerName = ownerNode.Item(0).InnerText
                 End If
             End If
-            Dim count As Integer = 0
             Dim duplicate As New Hashtable
             For i = 0 To xmlNodeList.Count - 1
                 Dim xmlNode As XmlNode = xmlNodeList(i)
