@@ -1,7 +1,7 @@
 Public Class Login
     Dim util As New Util
     Public authtoken As String
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles signin.Click
+    Private Sub signin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles signin.Click
         Try
 
             ' Emptiness is checked on the untrimmed text, so a whitespace-only entry passes here
@@ -9,14 +9,14 @@ Public Class Login
             If username.Text <> "" And password.Text <> "" Then
                 loginprogress.Visible = True
                 loginprogress.Value = 20
-                Dim Usrname As Object = username.Text.Trim()
-                Dim Pswrd As Object = password.Text.Trim()
+                Dim Usrname As String = username.Text.Trim()
+                Dim Pswrd As String = password.Text.Trim()
                 loginprogress.Value = 30
                 If util.service = "calravio" Then
-                    authtoken = util.generateCalravioTicket(CStr(Usrname), CStr(Pswrd))
+                    authtoken = util.generateCalravioTicket(Usrname, Pswrd)
 
                 Else
-                    authtoken = util.generateAuthToken(CStr(Usrname), CStr(Pswrd))
+                    authtoken = util.generateAuthToken(Usrname, Pswrd)
                 End If
                 loginprogress.Value = 50
 
