@@ -128,12 +128,12 @@ Public Class CalravioForm
             Dim list As IDictionaryEnumerator = imgList.GetEnumerator()
             Dim imgUrl As String = ""
             Dim cnt As Integer = imgList.Count
-            Dim step1 As Decimal
+            Dim percent As Decimal
             Dim count As Integer
             Dim filename As String
             ' An empty list makes 100 / cnt Infinity, which cannot convert to Decimal; the
             ' exception lands in the Catch below and reports a field-name error.
-            step1 = 100 / cnt
+            percent = 100 / cnt
             count = 0
             ' Files are saved under folder\view\field.
             util.imagepath = util.pathCheck(newfoldername & "\" & viewnamelink & "\" & delugename)
@@ -147,13 +147,13 @@ Public Class CalravioForm
                         util.fileDownload(imgUrl, filename)
                     End If
                 End If
-                ' count is Integer, so each add rounds: with 3 files, step1 is 33.33 and count
+                ' count is Integer, so each add rounds: with 3 files, percent is 33.33 and count
                 ' goes 33, 66, 99.
-                count = count + step1
+                count = count + percent
                 ' Keeps the bar below 100, because setting Value above the bar's Maximum throws.
                 ' With 1 file, count reaches 100 and drops back to 0.
                 If count >= 100 Then
-                    count = count - step1
+                    count = count - percent
                 End If
                 ProgressBar1.Value = count
             End While
@@ -167,17 +167,17 @@ Public Class CalravioForm
     End Sub
 
     Private Function getFileName(ByVal url As String, ByVal ID As String)
-        Dim str As String = "Failure"
+        Dim fName As String = "Failure"
         Try
             ' The name is the record ID plus the text between the first "_" and the last "&". For
             ' example, ".../x_report.pdf&a=1" with ID 45 gives "45_report.pdf".
             If url.IndexOf("_") <> -1 Then
-                Dim ss As String = url.Substring(url.IndexOf("_") + 1)
-                ss = ss.Remove(ss.LastIndexOf("&"))
-                If (ss = "") Then
+                Dim imgName As String = url.Substring(url.IndexOf("_") + 1)
+                imgName = imgName.Remove(imgName.LastIndexOf("&"))
+                If (imgName = "") Then
                     Return "Failure"
                 End If
-                str = ID & "_" & ss
+                fName = ID & "_" & imgName
             Else
                 ' The caller compares against the literal "Failure" to skip a record.
                 Return "Failure"
@@ -185,7 +185,7 @@ Public Class CalravioForm
         Catch ex As Exception
             util.WriteToErrorLog(ex.ToString(), ex.Message)
         End Try
-        Return str
+        Return fName
     End Function
 
 
@@ -207,7 +207,7 @@ Public Class CalravioForm
             ' Without a ticket there is no session to log out.
             If iamTicket <> "" Then
                 Dim uri As String = ConfigurationManager.AppSettings("calravioIamUrl") & "/logout?ticket=" & iamTicket & "&FROM_AGENT=true"
-                Dim response As String = util.getResponseFromUrl(uri, "")
+                util.getResponseFromUrl(uri, "")
             End If
         Catch ex As Exception
             ' Logout failures are only logged, so closing is never blocked.

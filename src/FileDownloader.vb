@@ -110,8 +110,8 @@ Public Class FileDownloader
                             ' "/own/a/f.png" gives fname "f.png" and owner "own".
                             imgUrl = imgUrl.Substring(1)
                             Dim fname As String = imgUrl.Substring(imgUrl.LastIndexOf("/") + 1)
-                            Dim owerLink As String = imgUrl.Substring(0, imgUrl.IndexOf("/"))
-                            imgUrl = appUtil.creatorUrl & "/DownloadFileFromMig.do?filepath=/" & fname & "&sharedBy=" & owerLink
+                            Dim ownerLink As String = imgUrl.Substring(0, imgUrl.IndexOf("/"))
+                            imgUrl = appUtil.creatorUrl & "/DownloadFileFromMig.do?filepath=/" & fname & "&sharedBy=" & ownerLink
 
                         Else
                             ' Keeps the existing query and only swaps the endpoint.
@@ -236,8 +236,7 @@ Public Class FileDownloader
         ' Picking the placeholder clears viewnamelink.
         viewnamelink = ""
         If viewname.Text <> "-Select-" Then
-            Dim checkinOutLink As String = ViewNameList(viewname.SelectedIndex.ToString + "-" + (viewname.Text))
-            viewnamelink = checkinOutLink
+            viewnamelink = ViewNameList(viewname.SelectedIndex.ToString + "-" + (viewname.Text))
         End If
     End Sub
 
