@@ -23,7 +23,7 @@ Public Class FileUploader
     Dim appowername As String
     Public errMsg As String
     Private ApplicationList As Hashtable
-    Private ViewNameList As Hashtable
+    Private FormNameList As Hashtable
     Private urlCount As Integer = 0
 
 
@@ -47,8 +47,8 @@ Public Class FileUploader
             xpath = "/response/result/application_list/applications/application"
 
 
-            ApplicationList = CType(utils.parserFieldXml _
-            (applicationmessuri, xpath, "application_name", "link_name", "MyApp", True, False), Hashtable)
+            ApplicationList = utils.parserFieldXml _
+            (applicationmessuri, xpath, "application_name", "link_name", "MyApp", True, False)
             uploadFormname.Items.Clear()
             uploadFormname.Text = ""
             uploadFormname.SelectedText = "-Select-"
@@ -75,7 +75,7 @@ Public Class FileUploader
 
         Do While hashenum.MoveNext()
             sKey = hashenum.Key.ToString()
-            loopcounter = CType(sKey.Remove(sKey.IndexOf("-")), Integer)
+            loopcounter = sKey.Remove(sKey.IndexOf("-"))
             sValue = sKey.Substring(sKey.IndexOf("-") + 1)
             listArray(loopcounter) = sValue
 
@@ -84,9 +84,9 @@ Public Class FileUploader
         Return listArray
     End Function
 
-    Private Sub appname_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uploadappname.SelectedIndexChanged
+    Private Sub uploadappname_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uploadappname.SelectedIndexChanged
         'getting links
-        applicationname = CType(ApplicationList(CType(uploadappname.SelectedIndex.ToString() & "-" & uploadappname.Text, String)), String)
+        applicationname = ApplicationList(uploadappname.SelectedIndex.ToString() & "-" & uploadappname.Text)
 
 
         Dim viewuri As String
@@ -100,8 +100,8 @@ Public Class FileUploader
         uploadFormname.Text = ""
         frmname = ""
         If Not uploadappname.Text = "-Select-" Then
-            ViewNameList = CType(utils.parserFieldXml(viewuri, xpath, "displayname", "componentname", "view", True, False), Hashtable)
-            uploadFormname.Items.AddRange(getList(ViewNameList))
+            FormNameList = utils.parserFieldXml(viewuri, xpath, "displayname", "componentname", "view", True, False)
+            uploadFormname.Items.AddRange(getList(FormNameList))
         End If
         uploadFormname.SelectedText = "-Select-"
     End Sub
@@ -135,18 +135,15 @@ Public Class FileUploader
             End If
 
             If Not message = "" Then
-                Dim messages As String = "Enter a value for " & message
-                MessageBox.Show(messages, "Invalid Field Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
+                MessageBox.Show("Enter a value for " & message, "Invalid Field Value", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
                 Exit Sub
             End If
             uploadProgressBar.Visible = True
             uploadProgressBar.Value = 10
-            Dim applicationowner As String = ""
-            Dim folderpath As String = newfoldername
             Dim fileList As Hashtable
 
             'Get the list of the files from the give folder path
-            fileList = getfileList(folderpath)
+            fileList = getfileList(newfoldername)
             uploadProgressBar.Value = 30
             ' Upload the files to the creator form
             uploadtocreatorform(fileList)
@@ -171,9 +168,9 @@ Public Class FileUploader
             dir = New DirectoryInfo(folderPath)
             files = dir.GetFiles()
             uploadProgressBar.Value = 15
-            For Each Str As IO.FileInfo In files
-                Dim filename As String = Str.Name
-                Dim filepath As Object = folderPath + "\" + filename
+            For Each folderFile As IO.FileInfo In files
+                Dim filename As String = folderFile.Name
+                Dim filepath As String = folderPath + "\" + filename
                 Dim fileDetail As FileInfo
                 fileDetail = My.Computer.FileSystem.GetFileInfo(filepath)
                 Dim filesizeinMB As Double = (fileDetail.Length / 1024) / 1024
@@ -203,7 +200,6 @@ Public Class FileUploader
     Private Sub uploadtocreatorform(ByVal ht As Hashtable)
         Dim filepath As String = ""
         Dim errorfilepath As String = ""
-        Dim lastFile As String = ""
         Try
             uploadProgressBar.Value = 0
             Dim totalFileCount As Integer = ht.Count
@@ -225,7 +221,6 @@ Public Class FileUploader
                 sKey = hashenum.Key.ToString()
                 filepath = ht(sKey)
                 Dim filename As String = filepath.Substring(filepath.LastIndexOf("\") + 1)
-                lastFile = filename
                 ' Drops the record prefix: "1234_report.pdf" becomes "report.pdf".
                 filename = filename.Substring(filename.IndexOf("_") + 1)
                 'If the filename has space . It converts to %20 in creator insted of space . So using URLDecode
@@ -290,7 +285,7 @@ Public Class FileUploader
     Private Sub uploadFormname_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uploadFormname.SelectedIndexChanged
         frmname = ""
         If Not uploadFormname.Text = "-Select-" Then
-            frmname = CType(ViewNameList(CType(uploadFormname.SelectedIndex.ToString() & "-" & uploadFormname.Text, String)), String)
+            frmname = FormNameList(uploadFormname.SelectedIndex.ToString() & "-" & uploadFormname.Text)
         End If
 
     End Sub
